@@ -1,0 +1,26 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Media
+Imports Silverlight
+Imports SilverlightApplication1
+Imports Xunit
+
+' Each test starts App as the plug-in does and works the page as a user would.
+Public Class MainPageTests
+
+    Private Shared Function Find(ByVal host As Plugin, ByVal name As String) As Object
+        Return host.App.RootVisual.FindName(name)
+    End Function
+
+    <Fact>
+    Public Sub StartListsTheCompaniesAndTagsEachHeaderButtonWithItsRow()
+        Dim host As New Plugin(New App(), 800, 300)
+        Dim lines = host.Screen().Split(Environment.NewLine)
+        Assert.Equal(Enumerable.Range(0, 11).Select(Function(row) $"{row * 20}: Company{row} | ContactName{row} |"), lines.Skip(1))
+        Dim stack As StackPanel = Find(host, "expStack")
+        For row = 0 To 10
+            Dim template As FrameworkElement = VisualTreeHelper.GetChild(stack.Children(row), 0)
+            Assert.Equal(row, template.FindName("HeaderButton").Tag)
+        Next
+    End Sub
+End Class
