@@ -45,9 +45,9 @@ Partial Public Class MainPage
 
 
         ' This measures how far the panel's bottom, plus a 100 pixel margin, extends past the
-        ' visible area. For example, with VerticalOffset 200, b.Bottom 600 and ViewportHeight 500,
-        ' the result is 200 + (600 + 100 - 500) = 400.
-        Dim yscroll As Double = expSV.VerticalOffset + (b.Bottom + 100 - expSV.ViewportHeight)
+        ' visible area. For example, with b.Bottom 600 and ViewportHeight 500, the result is
+        ' 600 + 100 - 500 = 200.
+        Dim yscroll As Double = b.Bottom + 100 - expSV.ViewportHeight
 
         Dim timer As DispatcherTimer = New DispatcherTimer()
         ' The distance above is measured when Expanded fires, but the scroll itself waits one

@@ -23,4 +23,27 @@ Public Class MainPageTests
             Assert.Equal(row, template.FindName("HeaderButton").Tag)
         Next
     End Sub
+
+    ' In a window 100 high scrolled to 20, Company3's header stands at 40 of the viewport, its bottom at 60.
+    <Fact>
+    Public Sub ExpandingBringsThePanelsBottomPlusMarginToTheViewportsBottomOneSecondLater()
+        Dim host As New Plugin(New App(), 800, 100)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        host.Scroll(20)
+        host.Click("Company3")
+        Assert.Equal(20.0, viewer.VerticalOffset)
+        host.Wait(1100)
+        Assert.Equal(20.0 + (60 + 100 - 100), viewer.VerticalOffset)
+    End Sub
+
+    <Fact>
+    Public Sub ExpandingScrollsOnceOnly()
+        Dim host As New Plugin(New App(), 800, 100)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        host.Click("Company3")
+        host.Wait(1100)
+        host.Scroll(0)
+        host.Wait(1100)
+        Assert.Equal(0.0, viewer.VerticalOffset)
+    End Sub
 End Class
