@@ -131,16 +131,22 @@ Namespace System.Windows.Controls
         Public ReadOnly Property ViewportHeight As Double
         Friend ExtentHeight As Double
 
+        ' Only a move of the offset is a change.
         Public Sub ScrollToVerticalOffset(ByVal offset As Double)
-            _VerticalOffset = offset
+            If Within(offset) = VerticalOffset Then Return
+            _VerticalOffset = Within(offset)
             Silverlight.Plugin.Changed = True
         End Sub
+
+        Private Function Within(ByVal offset As Double) As Double
+            Return Math.Max(0, Math.Min(offset, ExtentHeight - ViewportHeight))
+        End Function
 
         Friend Overrides Function ArrangeChildren(ByVal w As Double, ByVal h As Double) As Double
             Dim child = TryCast(Content, FrameworkElement)
             _ViewportHeight = h
             ExtentHeight = If(child Is Nothing, 0, child.Arrange(Me, 0, 0, w, Double.NaN))
-            _VerticalOffset = Math.Max(0, Math.Min(VerticalOffset, ExtentHeight - h))
+            _VerticalOffset = Within(VerticalOffset)
             If child IsNot Nothing Then child.Position = New Point(0, -VerticalOffset)
             Return h
         End Function
