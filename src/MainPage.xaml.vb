@@ -27,6 +27,10 @@ Partial Public Class MainPage
     End Sub
 
     Private Sub UpdateScroller()
+        ' newOffset's top edge, in expSV's coordinates, is brought to the top of the viewport.
+        Dim transformBounds As GeneralTransform = newOffset.TransformToVisual(expSV)
+        Dim b As Rect = transformBounds.TransformBounds(New Rect(New Point(newOffset.Margin.Left, newOffset.Margin.Top), newOffset.RenderSize))
+        expSV.ScrollToVerticalOffset(expSV.VerticalOffset + b.Top)
     End Sub
 
     Private Sub expanderPanel_Collapsed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)

@@ -46,4 +46,36 @@ Public Class MainPageTests
         host.Wait(1100)
         Assert.Equal(0.0, viewer.VerticalOffset)
     End Sub
+
+    ' In a window 100 high, collapsing Company1 brings Company2, at 40, to the top.
+    <Fact>
+    Public Sub CollapsingRealignsTheViewToTheNextPanel()
+        Dim host As New Plugin(New App(), 800, 100)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        host.Click("Company1")
+        host.Click("Company1")
+        Assert.Equal(40.0, viewer.VerticalOffset)
+    End Sub
+
+    ' Scrolled to 10, Company10 stands at 190; once it collapses the list ends at 20.
+    <Fact>
+    Public Sub CollapsingTheLastPanelRealignsTheViewToItself()
+        Dim host As New Plugin(New App(), 800, 200)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        host.Scroll(20)
+        host.Click("Company10")
+        host.Scroll(10)
+        host.Click("Company10")
+        Assert.Equal(20.0, viewer.VerticalOffset)
+    End Sub
+
+    <Fact>
+    Public Sub CollapsingRealignsOnceOnly()
+        Dim host As New Plugin(New App(), 800, 100)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        host.Click("Company1")
+        host.Click("Company1")
+        host.Scroll(0)
+        Assert.Equal(0.0, viewer.VerticalOffset)
+    End Sub
 End Class
