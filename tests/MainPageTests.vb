@@ -20,7 +20,7 @@ Public Class MainPageTests
         Dim stack As StackPanel = Find(host, "expStack")
         For row = 0 To 10
             Dim template As FrameworkElement = VisualTreeHelper.GetChild(stack.Children(row), 0)
-            Assert.Equal(row, template.FindName("HeaderButton").Tag)
+            Assert.Equal(Of Object)(row, template.FindName("HeaderButton").Tag)
         Next
     End Sub
 

@@ -112,8 +112,9 @@ Namespace Silverlight
 
         ' "offset O of M, viewport H", then each line of text inside the viewport as "Y: text text …".
         Public Function Screen() As String
+            Dim page = Viewer
             Dim lines As New List(Of String) From {String.Format(CultureInfo.InvariantCulture, "offset {0} of {1}, viewport {2}",
-                Viewer.VerticalOffset, Math.Max(0, Viewer.ExtentHeight - Viewer.ViewportHeight), Viewer.ViewportHeight)}
+                page.VerticalOffset, Math.Max(0, page.ExtentHeight - page.ViewportHeight), page.ViewportHeight)}
             For Each line In Shown().GroupBy(Function(shownText) shownText.Key)
                 lines.Add(line.Key.ToString(CultureInfo.InvariantCulture) & ": " & String.Join(" ", line.Select(Function(shownText) shownText.Value.Text.Trim())))
             Next

@@ -209,7 +209,6 @@ Namespace System.Windows
     End Enum
 
     Public Enum TextWrapping
-        NoWrap
         Wrap
     End Enum
 
