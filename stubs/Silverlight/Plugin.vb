@@ -64,7 +64,8 @@ Namespace Silverlight
 
         ' The texts whose top lies inside the viewport, top to bottom and left to right, with their Y there.
         Private Function Shown() As List(Of KeyValuePair(Of Double, TextBlock))
-            Dim top = Viewer.Origin().Y, bottom = top + Viewer.ViewportHeight
+            Dim page = Viewer
+            Dim top = page.Origin().Y, bottom = top + page.ViewportHeight
             Return (From block In Tree(App.RootVisual).OfType(Of TextBlock)()
                     Let place = block.Origin()
                     Where place.Y >= top AndAlso place.Y < bottom
