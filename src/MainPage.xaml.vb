@@ -346,6 +346,11 @@ Partial Public Class MainPage
         ' The focused element is taken to be a FrameworkElement inside expSV that carries a row
         ' Tag, such as the header button of the panel that was just collapsed.
         Dim focused As FrameworkElement = TryCast(FocusManager.GetFocusedElement(), FrameworkElement)
+        ' With nothing focused there is no panel to realign to; the handler is still detached.
+        If focused Is Nothing Then
+            RemoveHandler expSV.LayoutUpdated, AddressOf expSV_LayoutUpdated
+            Return
+        End If
 
         Dim transformBounds As GeneralTransform = focused.TransformToVisual(expSV)
         Dim b As Rect = transformBounds.TransformBounds(New Rect(New Point(focused.Margin.Left, focused.Margin.Top), focused.RenderSize))

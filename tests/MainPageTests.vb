@@ -3,6 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Media
 Imports Silverlight
 Imports SilverlightApplication1
+Imports Telerik.Windows.Controls
 Imports Xunit
 
 ' Each test starts App as the plug-in does and works the page as a user would.
@@ -76,6 +77,20 @@ Public Class MainPageTests
         host.Click("Company1")
         host.Click("Company1")
         host.Scroll(0)
+        Assert.Equal(0.0, viewer.VerticalOffset)
+    End Sub
+
+    ' A panel collapsed by code at the start, with nothing focused: no realignment, then or on a later click.
+    <Fact>
+    Public Sub CollapsingWithNothingFocusedLeavesTheView()
+        Dim host As New Plugin(New App(), 800, 100)
+        Dim viewer As ScrollViewer = Find(host, "expSV")
+        Dim panel As RadExpander = CType(Find(host, "expStack"), StackPanel).Children(3)
+        panel.IsExpanded = True
+        host.Wait(0)
+        panel.IsExpanded = False
+        host.Wait(0)
+        host.Click("Company1")
         Assert.Equal(0.0, viewer.VerticalOffset)
     End Sub
 End Class
