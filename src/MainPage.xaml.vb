@@ -12,7 +12,7 @@ Partial Public Class MainPage
     ''' This is set to the template root of the panel that follows the focused one, or of the last
     ''' panel when the focused one is last.
     ''' </summary>
-    Dim newOffset As FrameworkElement
+    Dim scrollTarget As FrameworkElement
 
     Public Sub New()
         ' Required to initialize variables
@@ -27,9 +27,9 @@ Partial Public Class MainPage
     End Sub
 
     Private Sub UpdateScroller()
-        ' newOffset's top edge, in expSV's coordinates, is brought to the top of the viewport.
-        Dim transformBounds As GeneralTransform = newOffset.TransformToVisual(expSV)
-        Dim b As Rect = transformBounds.TransformBounds(New Rect(New Point(newOffset.Margin.Left, newOffset.Margin.Top), newOffset.RenderSize))
+        ' scrollTarget's top edge, in expSV's coordinates, is brought to the top of the viewport.
+        Dim transformBounds As GeneralTransform = scrollTarget.TransformToVisual(expSV)
+        Dim b As Rect = transformBounds.TransformBounds(New Rect(New Point(scrollTarget.Margin.Left, scrollTarget.Margin.Top), scrollTarget.RenderSize))
         expSV.ScrollToVerticalOffset(expSV.VerticalOffset + b.Top)
     End Sub
 
@@ -370,7 +370,7 @@ Partial Public Class MainPage
                 Dim btn As Control = TryCast(expChl.FindName("HeaderButton"), Control)
                 If yet Then
 
-                    newOffset = expChl
+                    scrollTarget = expChl
                     Exit For
                 End If
 
@@ -380,7 +380,7 @@ Partial Public Class MainPage
                 If btn.Tag = focused.Tag Then
                     yet = True
                     If i = maxIndex Then
-                        newOffset = expChl
+                        scrollTarget = expChl
                         Exit For
                     End If
                 End If
