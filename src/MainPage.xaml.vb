@@ -327,15 +327,15 @@ Partial Public Class MainPage
             ' missing when this runs, that panel's button keeps no Tag.
             Dispatcher.BeginInvoke(Sub()
 
-                                       Dim tp As FrameworkElement = TryCast(VisualTreeHelper.GetChild(expanderPanel, 0), FrameworkElement)
-                                       If tp IsNot Nothing Then
-                                           Dim ctrl As Control = TryCast(tp.FindName("HeaderButton"), Control)
+                                       Dim templateRoot As FrameworkElement = TryCast(VisualTreeHelper.GetChild(expanderPanel, 0), FrameworkElement)
+                                       If templateRoot IsNot Nothing Then
+                                           Dim headerButton As Control = TryCast(templateRoot.FindName("HeaderButton"), Control)
 
                                            ' This Tag must hold the same row number as the element
                                            ' that has focus when a panel collapses, because
                                            ' expSV_LayoutUpdated matches the two Tags to find
                                            ' which panel that element belongs to.
-                                           ctrl.Tag = rowNumber
+                                           headerButton.Tag = rowNumber
                                        End If
                                    End Sub)
         Next
@@ -357,30 +357,30 @@ Partial Public Class MainPage
 
         Dim maxIndex As Integer = CType(expSV.Content, StackPanel).Children.Count
 
-        Dim yet As Boolean = False
+        Dim focusedFound As Boolean = False
         ' The count starts at 1 so that i = maxIndex means the last child of the stack.
         Dim i As Integer = 1
 
         ' Every child must be a RadExpander for this cast to work, since AddExpander only ever
         ' adds RadExpander panels to expStack.
         For Each exp As RadExpander In CType(expSV.Content, StackPanel).Children
-            Dim expChl As FrameworkElement = TryCast(VisualTreeHelper.GetChild(exp, 0), FrameworkElement)
+            Dim templateRoot As FrameworkElement = TryCast(VisualTreeHelper.GetChild(exp, 0), FrameworkElement)
 
-            If expChl IsNot Nothing Then
-                Dim btn As Control = TryCast(expChl.FindName("HeaderButton"), Control)
-                If yet Then
+            If templateRoot IsNot Nothing Then
+                Dim headerButton As Control = TryCast(templateRoot.FindName("HeaderButton"), Control)
+                If focusedFound Then
 
-                    scrollTarget = expChl
+                    scrollTarget = templateRoot
                     Exit For
                 End If
 
                 ' Once the focused panel is found, the next loop pass picks the panel after it. If
                 ' the focused panel is the last one (i = maxIndex), that panel itself is used
                 ' instead.
-                If btn.Tag = focused.Tag Then
-                    yet = True
+                If headerButton.Tag = focused.Tag Then
+                    focusedFound = True
                     If i = maxIndex Then
-                        scrollTarget = expChl
+                        scrollTarget = templateRoot
                         Exit For
                     End If
                 End If
